@@ -18,7 +18,7 @@ Namespace POSMySQL.POSControl
             builder.UserID = ConfigurationManager.AppSettings("DBUser")
             builder.Password = ConfigurationManager.AppSettings("DBPassword")
             builder.CharacterSet = "utf8mb4"
-            builder.SslMode = MySqlSslMode.None
+            builder.SslMode = MySqlSslMode.Disabled
             Dim cnn As New MySqlConnection(builder.ConnectionString)
             cnn.Open()
             Return cnn
