@@ -19,16 +19,11 @@ Namespace POSInventoryPOROModule
 
         Private ReadOnly objDB As CDBUtil
         Private ReadOnly objCnn As MySqlConnection
-        Private ReadOnly staffID As Integer
-        Private ReadOnly invID As Integer
-        Private ReadOnly langID As Integer
 
+        ' The staff, inventory and language of the caller: none of the members here depends on them.
         Public Sub New(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffID As Integer, ByVal invID As Integer, ByVal langID As Integer)
             Me.objDB = objDB
             Me.objCnn = objCnn
-            Me.staffID = staffID
-            Me.invID = invID
-            Me.langID = langID
         End Sub
 
         ' The inventories of the staff role for the document type.
