@@ -36,7 +36,7 @@
         <button id="DoPrintDocTransfer" runat="server">Print</button>
         <button id="DoCloseWindow" runat="server" type="button">Close</button>
         <asp:HiddenField ID="hddCloseBrowser" runat="server" />
-        <asp:Label ID="msgResponse" runat="server" />
+        <asp:Label ID="msgResponse" runat="server" EnableViewState="false" />
     </form>
     <script>
         var checkAll = document.getElementById('chks_11');

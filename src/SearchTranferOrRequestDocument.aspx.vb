@@ -262,7 +262,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
             lh2 = ListLangData(1).Lang ' "ต้นทาง"
             lh3 = ListLangData(2).Lang ' "ปลายทาง"
             lh4 = ListLangData(3).Lang ' "วันที่"
-            If Request.QueryString("Action") IsNot Nothing Or Request.QueryString("Action") = ActionForm.LoadForCreateDocument Then
+            If Request.QueryString("Action") IsNot Nothing AndAlso Request.QueryString("Action") = ActionForm.LoadForCreateDocument Then
                 lh5 = ListLangData(6).Lang ' "เลขที่เอกสารโอน"
             Else
                 lh5 = ListLangData(4).Lang ' "สถานะ"
@@ -937,11 +937,11 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 Else
                     docStatusText = CStr(docStatus)
                 End If
-                arrData = objInv.SearchRequestDocumentToCreateNewTransferDocument(RequestDocumentTypeID, docStatusText, startDate, endDate, strInvID, CInt(cInvID), CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = objInv.SearchRequestDocumentToCreateNewTransferDocument(RequestDocumentTypeID, docStatusText, startDate, endDate, strInvID, cInvID, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
                 ShowReport(arrData)
             ElseIf Request.QueryString("Action") = ActionForm.SearchRequestForAddtoBatch Then
                 trPMD.Style.Add("display", "none")
-                arrData = Me.objInv.Batch_SearchRequestDocumentForAddToBatch(documentTypeID, startDate, endDate, CInt(ddlInv.SelectedValue), CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = Me.objInv.Batch_SearchRequestDocumentForAddToBatch(documentTypeID, startDate, endDate, ddlInv.SelectedValue, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
                 ShowReport(arrData)
 
             ElseIf Request.QueryString("Action") = ActionForm.SearchRequestBatch Then
@@ -955,7 +955,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 ShowReport(arrDataBatch)
             ElseIf Request.QueryString("Action") = ActionForm.SearchTranferDocumentForCreateDocument Then
 
-                arrData = Me.objInv.SearchTransferDocumentToCreateNewRODocument(TranferDocumentTypeID, startDate, endDate, strInvID, CInt(cInvID))
+                arrData = Me.objInv.SearchTransferDocumentToCreateNewRODocument(TranferDocumentTypeID, startDate, endDate, strInvID, cInvID)
                 ShowReport(arrData)
             ElseIf Request.QueryString("Action") = ActionForm.SearchRecieveFromTranferDocument Then
                 arrData = Me.objInv.SearchROFromTransferDocument(documentTypeID, docStatus, startDate, endDate, cInvID)
@@ -993,7 +993,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
             Dim docID As Integer = CInt(_arrparam(0))
             Dim docShopId As Integer = CInt(_arrparam(1))
 
-            If objInv.RequestPrepareBatch_AddDocumentDataInToBatch(docID, docShopId, docData, resultText) Then
+            If objInv.RequestPrepareBatch_AddDocumentDataInToBatch(docID, docShopId, docData, resultText) AndAlso bResult Then
                 bResult = True
             Else
                 bResult = False
@@ -1059,6 +1059,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 
             End If
         Catch ex As Exception
+            msgResponse.Text = Server.HtmlEncode(ex.Message)
 
         End Try
     End Sub

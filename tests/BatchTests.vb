@@ -17,6 +17,7 @@ Public Class BatchTests
         Doc("OUT3", T, 2, 1, 2)
         Dim html = GetPage(AddTo & "50")
         Assert.Equal({"IN1", "IN2"}, Listed(html))
+        Assert.Equal({"IN1", "IN2", "OUT3"}, Listed(Body(PostBack(AddTo & "50", html, "__EVENTTARGET", "btnSearchDocument", "ddlInv", SelectAll))))
         Dim response = PostBack(AddTo & "50", html, "__EVENTTARGET", "DoAddRequestDocumentToBatch", "chk", first & "-1", "chk", second & "-1")
         Assert.Equal(Net.HttpStatusCode.Found, response.StatusCode)
         Assert.Equal(2, Count("SELECT COUNT(*) FROM documentbatchdetail WHERE BatchID = 50 AND BatchShopID = 1"))

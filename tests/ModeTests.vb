@@ -26,6 +26,7 @@ Public Class ModeTests
         Dim all = Body(PostBack(query, html, "__EVENTTARGET", "btnSearchDocument", "ddlDocumentStatus", "-1"))
         Assert.Equal({"IN1", "IN2"}, Listed(all))
         Assert.Contains("RequestDocumentTypeID=" & Request, Net.WebUtility.HtmlDecode(Results(all)))
+        Assert.Equal({"OUT3"}, Listed(Body(PostBack(query, html, "__EVENTTARGET", "btnSearchDocument", "ddlInv", SelectAll))))
     End Sub
 
     <Fact>
@@ -59,6 +60,7 @@ Public Class ModeTests
         Dim html = GetPage(Mode(7) & "&TranferDocumentTypeID=" & Request)
         Assert.Contains("<span id=""lb1"">Create receive document</span>", html)
         Assert.Equal({"IN1", "IN2"}, Listed(html))
+        Assert.Equal({"OUT3"}, Listed(Body(PostBack(Mode(7) & "&TranferDocumentTypeID=" & Request, html, "__EVENTTARGET", "btnSearchDocument", "ddlInv", SelectAll))))
     End Sub
 
     <Fact>

@@ -14,6 +14,8 @@ Public Module Site
     Public Const Page As String = "http://127.0.0.1:8080/SearchTranferOrRequestDocument.aspx?"
     ' The document type of the page's documentTypeID; staff role 1 has inventories 1 and 2 for it.
     Public Const T As Integer = 1002
+    ' The value of ddlInv's "Select All:" entry for staff role 1.
+    Public Const SelectAll As String = "-1,1,2"
     Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False})
     Private ReadOnly Db As New CDBUtil
     Private cnn As MySqlConnection

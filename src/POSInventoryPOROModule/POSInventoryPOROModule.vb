@@ -64,15 +64,15 @@ Namespace POSInventoryPOROModule
             Return SearchTransferOrRequestDocument(documentTypeID, docStatus, startDate, endDate, fromInvID, toInvID, delivery, includeNoDelivery)
         End Function
 
-        ' Requests raised by one of fromInvID towards toInvID, in one of the statuses (a comma list).
-        Public Function SearchRequestDocumentToCreateNewTransferDocument(ByVal documentTypeID As Integer, ByVal docStatus As String, ByVal startDate As Date, ByVal endDate As Date, ByVal fromInvID As String, ByVal toInvID As Integer, ByVal delivery As Boolean, ByVal includeNoDelivery As Boolean) As List(Of SearchDocumentResult_Data)
-            Return SearchDocuments("FIND_IN_SET(d.DocumentStatus, @status) AND FIND_IN_SET(d.InventoryID, @from) AND d.ToInventoryID = @to" & DeliveryRule,
+        ' Requests raised by one of fromInvID towards one of toInvID, in one of the statuses (comma lists).
+        Public Function SearchRequestDocumentToCreateNewTransferDocument(ByVal documentTypeID As Integer, ByVal docStatus As String, ByVal startDate As Date, ByVal endDate As Date, ByVal fromInvID As String, ByVal toInvID As String, ByVal delivery As Boolean, ByVal includeNoDelivery As Boolean) As List(Of SearchDocumentResult_Data)
+            Return SearchDocuments("FIND_IN_SET(d.DocumentStatus, @status) AND FIND_IN_SET(d.InventoryID, @from) AND FIND_IN_SET(d.ToInventoryID, @to)" & DeliveryRule,
                                    documentTypeID, startDate, endDate, "@status", docStatus, "@from", fromInvID, "@to", toInvID, "@delivery", delivery, "@noDelivery", includeNoDelivery)
         End Function
 
-        ' Transfers from one of fromInvID to toInvID that no receive document (but a cancelled one) was made from.
-        Public Function SearchTransferDocumentToCreateNewRODocument(ByVal documentTypeID As Integer, ByVal startDate As Date, ByVal endDate As Date, ByVal fromInvID As String, ByVal toInvID As Integer) As List(Of SearchDocumentResult_Data)
-            Return SearchDocuments("FIND_IN_SET(d.InventoryID, @from) AND d.ToInventoryID = @to" & OpenStatus &
+        ' Transfers from one of fromInvID to one of toInvID that no receive document (but a cancelled one) was made from.
+        Public Function SearchTransferDocumentToCreateNewRODocument(ByVal documentTypeID As Integer, ByVal startDate As Date, ByVal endDate As Date, ByVal fromInvID As String, ByVal toInvID As String) As List(Of SearchDocumentResult_Data)
+            Return SearchDocuments("FIND_IN_SET(d.InventoryID, @from) AND FIND_IN_SET(d.ToInventoryID, @to)" & OpenStatus &
                                    " AND NOT EXISTS (SELECT 1 FROM document o WHERE o.RefDocumentID = d.DocumentID AND o.RefDocumentShopID = d.ShopID AND o.DocumentStatus <> 99)",
                                    documentTypeID, startDate, endDate, "@from", fromInvID, "@to", toInvID)
         End Function
@@ -83,9 +83,9 @@ Namespace POSInventoryPOROModule
                                    documentTypeID, startDate, endDate, "@status", docStatus, "@inv", invID)
         End Function
 
-        ' Requests to toInvID that may go into a batch and that no batch holds yet.
-        Public Function Batch_SearchRequestDocumentForAddToBatch(ByVal documentTypeID As Integer, ByVal startDate As Date, ByVal endDate As Date, ByVal toInvID As Integer, ByVal delivery As Boolean, ByVal includeNoDelivery As Boolean) As List(Of SearchDocumentResult_Data)
-            Return SearchDocuments("d.ToInventoryID = @to" & OpenStatus & DeliveryRule &
+        ' Requests to one of toInvID (one ID or a comma list) that may go into a batch and that no batch holds yet.
+        Public Function Batch_SearchRequestDocumentForAddToBatch(ByVal documentTypeID As Integer, ByVal startDate As Date, ByVal endDate As Date, ByVal toInvID As String, ByVal delivery As Boolean, ByVal includeNoDelivery As Boolean) As List(Of SearchDocumentResult_Data)
+            Return SearchDocuments("FIND_IN_SET(d.ToInventoryID, @to)" & OpenStatus & DeliveryRule &
                                    " AND NOT EXISTS (SELECT 1 FROM documentbatchdetail b WHERE b.DocumentID = d.DocumentID AND b.DocumentShopID = d.ShopID)",
                                    documentTypeID, startDate, endDate, "@to", toInvID, "@delivery", delivery, "@noDelivery", includeNoDelivery)
         End Function
