@@ -5,7 +5,7 @@ Public Class HqTests
     <Fact>
     Public Sub HqModeSearchesTheDatabaseOfTheOnlineMode()
         Sql("CREATE DATABASE IF NOT EXISTS inventory_hq")
-        For Each table In {"inventory", "staffroleinventory", "inventoryview", "document", "documentbatch", "documentbatchdetail", "ipconnection", "programproperty"}
+        For Each table In Tables
             Sql("CREATE TABLE IF NOT EXISTS inventory_hq." & table & " LIKE inventory." & table)
         Next
         Reset()

@@ -20,6 +20,8 @@ Public Module Site
     Private ReadOnly Db As New CDBUtil
     Private cnn As MySqlConnection
     Private nextID As Integer
+    ' The tables of schema.sql.
+    Public ReadOnly Tables As String() = {"inventory", "staffroleinventory", "inventoryview", "document", "documentbatch", "documentbatchdetail", "ipconnection", "programproperty"}
 
     Public Function Connection() As MySqlConnection
         If cnn Is Nothing Then
@@ -39,7 +41,7 @@ Public Module Site
 
     ' Empties the tables of db; inventories 1 to 4, role 1 has 1 and 2 for type T, and T goes 1 -> 2, 1 -> 3, 2 -> 1.
     Public Sub Reset(Optional ByVal db As String = "inventory")
-        For Each table In {"inventory", "staffroleinventory", "inventoryview", "document", "documentbatch", "documentbatchdetail", "ipconnection", "programproperty"}
+        For Each table In Tables
             Sql("DELETE FROM " & db & "." & table)
         Next
         Sql("INSERT INTO " & db & ".inventory VALUES (1, 'Main store'), (2, 'Branch A'), (3, 'Branch B'), (4, 'Outside')")
