@@ -1128,8 +1128,8 @@ Partial Class Inventory_SearchTranferOrRequestDocument
         Dim chkStr As String = ""
         Dim resultText As String = ""
         chkStr = Request.Form("chk")
-        Dim ShopIDs() As Integer = {}
         Dim docIDs() As Integer = {}
+        Dim ShopIDs() As Integer = {}
         Dim data As String() = {}
         Dim strData As String = ""
         Session("docBatchId") = Nothing
@@ -1146,13 +1146,13 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                     Dim Doc() As String = data(i).Split("-")
 
 
-                    ReDim Preserve ShopIDs(ShopIDs.Length)
-                    ShopIDs(ShopIDs.Length - 1) = CInt(Doc(0))
-
-
-
                     ReDim Preserve docIDs(docIDs.Length)
-                    docIDs(docIDs.Length - 1) = CInt(Doc(1))
+                    docIDs(docIDs.Length - 1) = CInt(Doc(0))
+
+
+
+                    ReDim Preserve ShopIDs(ShopIDs.Length)
+                    ShopIDs(ShopIDs.Length - 1) = CInt(Doc(1))
 
                 Next
             Else
@@ -1163,20 +1163,20 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 Dim Doc2() As String = data(0).Split("-")
 
 
-                ReDim Preserve ShopIDs(ShopIDs.Length)
-                ShopIDs(ShopIDs.Length - 1) = CInt(Doc2(0))
-
-
                 ReDim Preserve docIDs(docIDs.Length)
-                docIDs(docIDs.Length - 1) = CInt(Doc2(1))
+                docIDs(docIDs.Length - 1) = CInt(Doc2(0))
+
+
+                ReDim Preserve ShopIDs(ShopIDs.Length)
+                ShopIDs(ShopIDs.Length - 1) = CInt(Doc2(1))
 
             End If
 
         End If
         If data.Count > 0 Then
             'send data
-            Session("docBatchId") = ShopIDs
-            Session("docBatchShopId") = docIDs
+            Session("docBatchId") = docIDs
+            Session("docBatchShopId") = ShopIDs
             Response.Redirect("Report/CrDocRequestAndTransfer.aspx?0=0" & Me.pms_url)
         End If
     End Sub
