@@ -896,12 +896,12 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     End Sub
     Sub SearchDocument(ByVal documentTypeID As Integer, ByVal docStatus As Integer, ByVal cInvID As String, ByVal toInvID As String, ByVal startDate As Date, ByVal endDate As Date)
         Dim arrObj As List(Of ListInventory_Data)
-        Dim resultTex As String = ""
+        Dim resultText As String = ""
         arrObj = New List(Of ListInventory_Data)
-        Me.objInv.ListInventoryName(staffRoleID, documentTypeID, arrObj, resultTex)
+        Me.objInv.ListInventoryName(staffRoleID, documentTypeID, arrObj, resultText)
         Dim docStatusText As String
         Dim strInvID As String = "0"
-        If Me.objInv.ListInventoryViewForSelectInventory(cInvID, documentTypeID, arrObj, resultTex) = True Then
+        If Me.objInv.ListInventoryViewForSelectInventory(cInvID, documentTypeID, arrObj, resultText) = True Then
             If arrObj.Count > 0 Then
                 If toInvID = -1 Then
                     If arrObj.Count > 0 Then
