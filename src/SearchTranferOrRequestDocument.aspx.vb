@@ -179,7 +179,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 If Request.QueryString("Action") = ActionForm.SearchRequestBatch Or Request.QueryString("Action") = ActionForm.SearchRequestForAddtoBatch Or Request.QueryString("Action") = ActionForm.SearchTranferDocumentForCreateDocument Or Request.QueryString("Action") = ActionForm.SearchStockCountAndRequestDocument Then
                     ShopInfo(0)
                     Me.ddlInv.SelectedValue = InvId
-                    ToShopInfo(0, CInt(InvId))
+                    ToShopInfo(0, InvId)
                 Else
                     ShopInfo(0)
                     Me.ddlInv.SelectedValue = Request.QueryString("InvenID")
@@ -937,11 +937,11 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 Else
                     docStatusText = CStr(docStatus)
                 End If
-                arrData = objInv.SearchRequestDocumentToCreateNewTransferDocument(RequestDocumentTypeID, docStatusText, startDate, endDate, strInvID, cInvID, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = objInv.SearchRequestDocumentToCreateNewTransferDocument(RequestDocumentTypeID, docStatusText, startDate, endDate, strInvID, cInvID, Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
                 ShowReport(arrData)
             ElseIf Request.QueryString("Action") = ActionForm.SearchRequestForAddtoBatch Then
                 trPMD.Style.Add("display", "none")
-                arrData = Me.objInv.Batch_SearchRequestDocumentForAddToBatch(documentTypeID, startDate, endDate, ddlInv.SelectedValue, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = Me.objInv.Batch_SearchRequestDocumentForAddToBatch(documentTypeID, startDate, endDate, ddlInv.SelectedValue, Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
                 ShowReport(arrData)
 
             ElseIf Request.QueryString("Action") = ActionForm.SearchRequestBatch Then
@@ -951,7 +951,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                     docStatusText = CStr(docStatus)
                 End If
 
-                arrDataBatch = Me.objInv.Batch_SearchRequestBatch(documentTypeID, docStatusText, startDate, endDate, CStr(InvId), CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrDataBatch = Me.objInv.Batch_SearchRequestBatch(documentTypeID, docStatusText, startDate, endDate, CStr(InvId), Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
                 ShowReport(arrDataBatch)
             ElseIf Request.QueryString("Action") = ActionForm.SearchTranferDocumentForCreateDocument Then
 
@@ -961,7 +961,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 arrData = Me.objInv.SearchROFromTransferDocument(documentTypeID, docStatus, startDate, endDate, cInvID)
                 ShowReport(arrData)
             ElseIf Request.QueryString("Action") = ActionForm.SearchStockCountAndRequestDocument Then
-                arrData = Me.objInv.StockCountAndRequest_SearchDocument(1, docStatus, startDate, endDate, cInvID, strInvID, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = Me.objInv.StockCountAndRequest_SearchDocument(1, docStatus, startDate, endDate, cInvID, strInvID, Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
 
                 ShowReport(arrData)
             ElseIf Request.QueryString("Action") = ActionForm.SearchBatchNumberForPrint Then
@@ -970,16 +970,16 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 Else
                     docStatusText = CStr(docStatus)
                 End If
-                arrDataBatch = Me.objInv.Batch_SearchRequestBatch(documentTypeID, docStatusText, startDate, endDate, CStr(InvId), CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrDataBatch = Me.objInv.Batch_SearchRequestBatch(documentTypeID, docStatusText, startDate, endDate, CStr(InvId), Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
                 ShowReport(arrDataBatch, True)
 
 
             Else
-                arrData = Me.objInv.SearchTransferOrRequestDocument(documentTypeID, docStatus, startDate, endDate, cInvID, strInvID, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+                arrData = Me.objInv.SearchTransferOrRequestDocument(documentTypeID, docStatus, startDate, endDate, cInvID, strInvID, Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
                 ShowReport(arrData)
             End If
         Else
-            arrData = Me.objInv.SearchTransferOrRequestDocument(documentTypeID, docStatus, startDate, endDate, cInvID, strInvID, CBool(Me.chkDelivery.Checked), CBool(Me.chkIncludeNoDelivery.Checked))
+            arrData = Me.objInv.SearchTransferOrRequestDocument(documentTypeID, docStatus, startDate, endDate, cInvID, strInvID, Me.chkDelivery.Checked, Me.chkIncludeNoDelivery.Checked)
             ShowReport(arrData)
         End If
     End Sub
