@@ -120,7 +120,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 
         If Request.QueryString("RequestFormID") = "PackingManagement" Then
             'Must close parent window and redirect to load Prepare pack document
-            hddCloseBrowser.Value = "'" & System.Web.HttpUtility.JavaScriptStringEncode(Server.UrlEncode(requestFormID) & ".aspx?Action=2&DocumentID=" & QueryUrlValue("DocumentID") & "&DocumentShopID=" & QueryUrlValue("DocumentShopID") & "&OldDocumentID=" & QueryUrlValue("DocumentID") & "&OldDocumentShopID=" & QueryUrlValue("DocumentShopID") & pms_url) & "';window.close();"
+            hddCloseBrowser.Value = "'" & System.Web.HttpUtility.JavaScriptStringEncode(Server.UrlEncode(requestFormID) & ".aspx?Action=" & ActionForm.LoadNewDocument & "&DocumentID=" & QueryUrlValue("DocumentID") & "&DocumentShopID=" & QueryUrlValue("DocumentShopID") & "&OldDocumentID=" & QueryUrlValue("DocumentID") & "&OldDocumentShopID=" & QueryUrlValue("DocumentShopID") & pms_url) & "';window.close();"
         Else
             hddCloseBrowser.Value = ""
         End If
@@ -326,7 +326,7 @@ Partial Class Inventory_SearchTranferOrRequestDocument
         End If
         Dim cof As String = ""
         Dim y As Integer = 0
-        DoCloseWindow.Attributes("onclick") = "javascript:window.parent.opener.document.location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Server.UrlEncode(requestFormID) & ".aspx?Action=2&DocumentID=" & QueryUrlValue("DocumentID") & "&DocumentShopID=" & QueryUrlValue("DocumentShopID") & "&OldDocumentID=" & QueryUrlValue("DocumentID") & "&OldDocumentShopID=" & QueryUrlValue("DocumentShopID") & pms_url) & "';window.close();"
+        DoCloseWindow.Attributes("onclick") = "javascript:window.parent.opener.document.location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Server.UrlEncode(requestFormID) & ".aspx?Action=" & ActionForm.LoadNewDocument & "&DocumentID=" & QueryUrlValue("DocumentID") & "&DocumentShopID=" & QueryUrlValue("DocumentShopID") & "&OldDocumentID=" & QueryUrlValue("DocumentID") & "&OldDocumentShopID=" & QueryUrlValue("DocumentShopID") & pms_url) & "';window.close();"
 
         If Request.QueryString("Action") = ActionForm.SearchRecieveFromTranferDocument Then
             trPMD.Style.Add("display", "none")
