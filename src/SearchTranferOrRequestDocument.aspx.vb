@@ -22,7 +22,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     Dim docData As POSInventoryPOROModule.Document_Data
     Dim docBatchData As POSInventoryPOROModule.RequestAndPrepareBatch_Data
     Dim objInv As POSInventoryPOROModule.POSInventoryPOROModule
-    Dim InvC As System.Globalization.CultureInfo = CultureInfo.InvariantCulture
     Dim ListLangData As New List(Of Language_Data)
     Dim InvId As Integer = 1
     Dim langID As Integer = 2
@@ -204,7 +203,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
             End If
 
 
-            Dim selDate As String() = New String(2) {}
             If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
                 Dim start As Date = New Date(CInt(Me.RdoDocs_DdlYear.SelectedValue), CInt(Me.RdoDocs_DdlMonth.SelectedValue), CInt(Me.RdoDocs_DdlDay.SelectedValue))
                 Dim endDate As Date = New Date(CInt(Me.RdoDoce_DdlYear.SelectedValue), CInt(Me.RdoDoce_DdlMonth.SelectedValue), CInt(Me.RdoDoce_DdlDay.SelectedValue))
@@ -214,7 +212,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
         End If
 
         If Request.Form("ddlDisplay") IsNot Nothing AndAlso IsNumeric(Request.Form("ddlDisplay")) Then
-            Dim selDate As String() = New String(2) {}
             If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
                 Dim start As Date = New Date(CInt(Me.RdoDocs_DdlYear.SelectedValue), CInt(Me.RdoDocs_DdlMonth.SelectedValue), CInt(Me.RdoDocs_DdlDay.SelectedValue))
                 Dim endDate As Date = New Date(CInt(Me.RdoDoce_DdlYear.SelectedValue), CInt(Me.RdoDoce_DdlMonth.SelectedValue), CInt(Me.RdoDoce_DdlDay.SelectedValue))
@@ -277,20 +274,10 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 #End Region
     Sub ShowReport(ByVal objData As List(Of SearchDocumentResult_Data))
 
-        Dim cUrl As String = ""
         Dim p_cUrl As String = ""
-        Dim Group As Integer = 0
-        Dim userGroup As Integer = 0
-        Dim staffGroupId As Integer = 0
         Dim i As Integer = 0
         Dim countData As Integer = 0
-        Dim countData1 As Integer = 0
         Dim j As Integer = 0
-        If Request.QueryString("page") = Nothing Then
-            cUrl = "&selStartDay=" & Me.RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & Me.RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & Me.RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & Me.RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & Me.RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & Me.RdoDoce_DdlYear.SelectedValue & "&selShopID=" & Me.ddlInv.SelectedValue & "&selDocumentStatus=" & Me.ddlDocumentStatus.SelectedValue
-        Else
-            cUrl = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
         Dim page As Integer
 
         If Request.Form("ddlDisplay") Is Nothing Then
@@ -324,8 +311,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
                 p_cUrl = Server.UrlEncode(requestFormID) & ".aspx?Action=" & ActionForm.LoadNewDocument & pms_url
             End If
         End If
-        Dim cof As String = ""
-        Dim y As Integer = 0
         DoCloseWindow.Attributes("onclick") = "javascript:window.parent.opener.document.location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Server.UrlEncode(requestFormID) & ".aspx?Action=" & ActionForm.LoadNewDocument & "&DocumentID=" & QueryUrlValue("DocumentID") & "&DocumentShopID=" & QueryUrlValue("DocumentShopID") & "&OldDocumentID=" & QueryUrlValue("DocumentID") & "&OldDocumentShopID=" & QueryUrlValue("DocumentShopID") & pms_url) & "';window.close();"
 
         If Request.QueryString("Action") = ActionForm.SearchRecieveFromTranferDocument Then
@@ -434,20 +419,10 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 
     End Sub
     Sub ShowReport(ByVal objData As List(Of SearchDocumentBatchResult_Data))
-        Dim cUrl As String = ""
         Dim p_cUrl As String = ""
-        Dim Group As Integer = 0
-        Dim userGroup As Integer = 0
-        Dim staffGroupId As Integer = 0
         Dim i As Integer = 0
         Dim countData As Integer = 0
-        Dim countData1 As Integer = 0
         Dim j As Integer = 0
-        If Request.QueryString("page") = Nothing Then
-            cUrl = "&selStartDay=" & Me.RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & Me.RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & Me.RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & Me.RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & Me.RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & Me.RdoDoce_DdlYear.SelectedValue & "&selShopID=" & Me.ddlInv.SelectedValue & "&selDocumentStatus=" & Me.ddlDocumentStatus.SelectedValue
-        Else
-            cUrl = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
         Dim page As Integer
 
         If Request.Form("ddlDisplay") Is Nothing Then
@@ -467,8 +442,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
         Dim startShow As Integer = 0
         Dim endShow As Integer = 0
         p_cUrl = Server.UrlEncode(requestFormID) & ".aspx?Action=" & ActionForm.LoadNewDocument & pms_url
-        Dim cof As String = ""
-        Dim y As Integer = 0
 
         trPMD.Style.Add("display", "none")
         Dim sb As StringBuilder = New StringBuilder()
@@ -545,20 +518,10 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     End Sub
 
     Sub ShowReport(ByVal objData As List(Of SearchDocumentBatchResult_Data), ForPrintTranfer As Boolean)
-        Dim cUrl As String = ""
         Dim p_cUrl As String = ""
-        Dim Group As Integer = 0
-        Dim userGroup As Integer = 0
-        Dim staffGroupId As Integer = 0
         Dim i As Integer = 0
         Dim countData As Integer = 0
-        Dim countData1 As Integer = 0
         Dim j As Integer = 0
-        If Request.QueryString("page") = Nothing Then
-            cUrl = "&selStartDay=" & Me.RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & Me.RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & Me.RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & Me.RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & Me.RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & Me.RdoDoce_DdlYear.SelectedValue & "&selShopID=" & Me.ddlInv.SelectedValue & "&selDocumentStatus=" & Me.ddlDocumentStatus.SelectedValue
-        Else
-            cUrl = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
         Dim page As Integer
 
         If Request.Form("ddlDisplay") Is Nothing Then
@@ -578,8 +541,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
         Dim startShow As Integer = 0
         Dim endShow As Integer = 0
         p_cUrl = requestFormID & ".aspx?Action=" & ActionForm.LoadNewDocument & pms_url
-        Dim cof As String = ""
-        Dim y As Integer = 0
 
         trPMD.Style.Add("display", "none")
         Dim sb As StringBuilder = New StringBuilder()
@@ -1051,7 +1012,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 
     Protected Sub btnSearchDocument_ServerClick(sender As Object, e As EventArgs) Handles btnSearchDocument.ServerClick
         Try
-            Dim selDate As String() = New String(2) {}
             If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
                 Dim startDate As Date = New Date(CInt(Me.RdoDocs_DdlYear.SelectedValue), CInt(Me.RdoDocs_DdlMonth.SelectedValue), CInt(Me.RdoDocs_DdlDay.SelectedValue))
                 Dim endDate As Date = New Date(CInt(Me.RdoDoce_DdlYear.SelectedValue), CInt(Me.RdoDoce_DdlMonth.SelectedValue), CInt(Me.RdoDoce_DdlDay.SelectedValue))
@@ -1126,7 +1086,6 @@ Partial Class Inventory_SearchTranferOrRequestDocument
 
     Protected Sub DoPrintDocTransfer_ServerClick(sender As Object, e As EventArgs) Handles DoPrintDocTransfer.ServerClick
         Dim chkStr As String = ""
-        Dim resultText As String = ""
         chkStr = Request.Form("chk")
         Dim docIDs() As Integer = {}
         Dim ShopIDs() As Integer = {}
