@@ -1,7 +1,7 @@
 Imports POSMySQL.POSControl
 Imports Xunit
 
-' Jobs 4 and 9: adding request documents to a batch, and printing batches.
+' Adding request documents to a batch, and printing batches.
 Public Class BatchTests
     Private Const AddTo As String = "Action=5&documentTypeID=1002&InvenID=1&StaffRoleID=1&LangID=2&requestFormID=RequestBatch&DocumentShopID=1&DocumentID="
 

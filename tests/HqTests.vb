@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 14 and 15: the head office's database, and the return to the opener.
+' The head office's database, and the return to the opener.
 Public Class HqTests
     <Fact>
     Public Sub HqModeSearchesTheDatabaseOfTheOnlineMode()

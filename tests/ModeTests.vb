@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 3, 5, 6, 7 and 8: the searches of Action 4, 6, 7, 8 and 9.
+' The searches of Action 4, 6, 7, 8 and 9.
 Public Class ModeTests
     Private Const Request As Integer = 1001
     Private Const Receive As Integer = 1003

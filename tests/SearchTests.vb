@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 1, 2 and 10-13: the default search, its criteria, paging, the inventory lists, Back and the languages.
+' The default search, its criteria, paging, the inventory lists, Back and the languages.
 Public Class SearchTests
     Private Const Open As String = "documentTypeID=1002&InvenID=1&StaffRoleID=1&LangID=2&requestFormID=TransferDocument"
 
