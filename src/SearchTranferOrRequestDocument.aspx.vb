@@ -748,17 +748,17 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     Sub ShopInfo(ByVal selShop As Integer)
         Dim i As Integer
         Dim lst As New List(Of Shop_Data)
-        Dim objInv As New List(Of ListInventory_Data)
+        Dim lstInventory As New List(Of ListInventory_Data)
         Dim inventoryID As String = "-1"
-        Me.objInv.ListInventoryName(staffRoleID, documentTypeID, objInv)
-        If objInv.Count > 0 Then
+        Me.objInv.ListInventoryName(staffRoleID, documentTypeID, lstInventory)
+        If lstInventory.Count > 0 Then
 
             ddlInv.Items.Clear()
             If ddlInv.Items.Count = 0 Then
-                For i = 0 To objInv.Count - 1
-                    ddlInv.Items.Insert(i, objInv(i).InventoryName)
-                    ddlInv.Items(i).Value = objInv(i).InventoryID
-                    inventoryID &= "," & objInv(i).InventoryID.ToString
+                For i = 0 To lstInventory.Count - 1
+                    ddlInv.Items.Insert(i, lstInventory(i).InventoryName)
+                    ddlInv.Items(i).Value = lstInventory(i).InventoryID
+                    inventoryID &= "," & lstInventory(i).InventoryID.ToString
                 Next
             End If
 
@@ -786,14 +786,14 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     Sub ToShopInfo(ByVal selShop As Integer, ByVal fromInvID As Integer)
         Dim i As Integer
         Dim lst As New List(Of Shop_Data)
-        Dim objInv As New List(Of ListInventory_Data)
-        Me.objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, documentTypeID, objInv)
-        If objInv.Count > 0 Then
+        Dim lstInventory As New List(Of ListInventory_Data)
+        Me.objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, documentTypeID, lstInventory)
+        If lstInventory.Count > 0 Then
             ddlToInv.Items.Clear()
             If ddlToInv.Items.Count = 0 Then
-                For i = 0 To objInv.Count - 1
-                    ddlToInv.Items.Insert(i, objInv(i).InventoryName)
-                    ddlToInv.Items(i).Value = objInv(i).InventoryID
+                For i = 0 To lstInventory.Count - 1
+                    ddlToInv.Items.Insert(i, lstInventory(i).InventoryName)
+                    ddlToInv.Items(i).Value = lstInventory(i).InventoryID
                 Next
             End If
 
@@ -822,14 +822,14 @@ Partial Class Inventory_SearchTranferOrRequestDocument
     Sub ToShopInfo(ByVal selShop As Integer, ByVal fromInvID As String)
         Dim i As Integer
         Dim lst As New List(Of Shop_Data)
-        Dim objInv As New List(Of ListInventory_Data)
-        Me.objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, documentTypeID, objInv)
-        If objInv.Count > 0 Then
+        Dim lstInventory As New List(Of ListInventory_Data)
+        Me.objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, documentTypeID, lstInventory)
+        If lstInventory.Count > 0 Then
             ddlToInv.Items.Clear()
             If ddlToInv.Items.Count = 0 Then
-                For i = 0 To objInv.Count - 1
-                    ddlToInv.Items.Insert(i, objInv(i).InventoryName)
-                    ddlToInv.Items(i).Value = objInv(i).InventoryID
+                For i = 0 To lstInventory.Count - 1
+                    ddlToInv.Items.Insert(i, lstInventory(i).InventoryName)
+                    ddlToInv.Items(i).Value = lstInventory(i).InventoryID
                 Next
             End If
 
